@@ -1,0 +1,6 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class InvestigationBLL
+    End Class
+
+End Namespace
