@@ -755,7 +755,7 @@ Partial Class LabResult_TestResultSearch
                     sb.Append("<div style='width: 100%; float: left;background-color: rgb(0, 114, 198);height: 30px;padding-top: 12px;margin-left: -6px;padding-left: 9px;'>")
                     sb.Append("<input type='button' id='btnSend' style=' float: left;' value='Send Mail' class='NewButton' title='click Here To Send Mail' />&nbsp;&nbsp;&nbsp;<input type='button' style='width: 17%; float: left;margin-left: 14px;' id='btnCancel' value='Cancel' class='NewButton' title='click Here To Cancel' />")
                     sb.Append("<div style='display:none;float: left;' id='DivSendingLoading'><img style='height: 18px;' src='../PP/img/loading.gif' id='imgloading' /><label>Sending Mail.....</label></div><div style='display:none;float: left;' id='DivSendingCompleted'>Sending Completed</div>")
-                    sb.Append("</div>")
+                    sb.Append("</div></div>")
 
                     DivMailConfirm.InnerHtml = sb.ToString()
 
