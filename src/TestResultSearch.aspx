@@ -25,6 +25,14 @@
         function ToDate() { $('#txtToDate').datepicker({ dateFormat: 'dd/mm/yy' }); }
         function PrintPreview(url) { window.open(url, '_blank'); }
         function OpenMailDialog() { $('#DivMailConfirm').show(); }
+        $(document).on('click', '#btnCancel', function () { $('#DivMailConfirm').hide(); });
+        $(document).on('click', '#btnSend', function () {
+            $('#DivSendingLoading').show();
+            $.post('ResultPrintPreview.aspx?Page=ResultMail')
+                .done(function () { $('#DivSendingCompleted').show(); })
+                .fail(function () { ShowError('Error', 'Mail not sent'); })
+                .always(function () { $('#DivSendingLoading').hide(); });
+        });
 
         // Lookup boxes: the text box, its hidden code, the list under it and the LoadAjax type.
         var lookups = { txtCustomer: ['HidCustCode', 'Company'], txtInsurance: ['HidInsurance', 'Insurence'], txtDoctor: ['HidDoctor', 'Doctor'], txtTestName: ['HidTestname', 'TestName'] };

@@ -52,6 +52,11 @@ Public Class SiteClient
         Return Regex.Match(Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;[^&]*&#39;\)"">" & Regex.Escape(text) & "</a>").Groups(1).Value
     End Function
 
+    ''' <summary>Another page's text, fetched beside this one as a script or a new window does.</summary>
+    Public Function Fetch(ByVal url As String, Optional ByVal post As Boolean = False) As String
+        Return If(post, _client.PostAsync(url, Nothing), _client.GetAsync(url)).Result.Content.ReadAsStringAsync().Result
+    End Function
+
     ''' <summary>Calls a page method as the page's script proxy does; its answer, unwrapped.</summary>
     Public Function CallPageMethod(ByVal url As String, ByVal json As String) As String
         Dim answer As String = _client.PostAsync(url, New StringContent(json, Text.Encoding.UTF8, "application/json")).Result.Content.ReadAsStringAsync().Result

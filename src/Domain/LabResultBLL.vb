@@ -54,6 +54,19 @@ Namespace Cylaza.Mediware.CAS.Domain
                 New MySqlParameter("@HoCode", hoCode), New MySqlParameter("@BmcSlno", bmcSlno), New MySqlParameter("@LbCode", lbCode))
         End Function
 
+        ''' <summary>
+        ''' One test of a bill with its result, the bill and the patient, for printing or mailing.
+        ''' </summary>
+        Public Function GetResultForPrint(ByVal hoCode As String, ByVal bmcSlno As String, ByVal bmcCnt As String) As DataTable
+            Return DataAccess.GetDataTable("SELECT billmast.PT_NO, patient.PTC_PTNAME, patient.PTC_EMAIL, billmast.BM_NO, billmast.BMD_DATE, " &
+                "prodesc.PDC_DESC, testresult.TSC_RESULT, testresult.TSC_UNIT, testresult.TSD_RESULTDATE FROM testresult " &
+                "JOIN billmast ON billmast.BMC_SLNO = testresult.BMC_SLNO " &
+                "LEFT JOIN patient ON patient.PT_NO = billmast.PT_NO " &
+                "LEFT JOIN prodesc ON prodesc.PD_CODE = testresult.TSC_PDCODESUB " &
+                "WHERE billmast.HO_CODE = @HoCode AND testresult.BMC_SLNO = @BmcSlno AND testresult.BMC_CNT = @BmcCnt",
+                New MySqlParameter("@HoCode", hoCode), New MySqlParameter("@BmcSlno", bmcSlno), New MySqlParameter("@BmcCnt", bmcCnt))
+        End Function
+
     End Class
 
 End Namespace

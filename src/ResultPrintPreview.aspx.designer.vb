@@ -1,0 +1,16 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class LabResult_ResultPrintPreview
+
+    '''<summary>
+    '''rptResult control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents rptResult As Global.System.Web.UI.WebControls.Repeater
+
+End Class
