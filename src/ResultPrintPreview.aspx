@@ -17,14 +17,14 @@
         <asp:Repeater ID="rptResult" runat="server">
             <ItemTemplate>
                 <tr>
-                    <td><%# Eval("PT_NO") %></td>
-                    <td><%# Eval("PTC_PTNAME") %></td>
-                    <td><%# Eval("BM_NO") %></td>
-                    <td><%# Eval("BMD_DATE", "{0:dd/MM/yyyy}") %></td>
-                    <td><%# Eval("PDC_DESC") %></td>
-                    <td><%# Eval("TSC_RESULT") %></td>
-                    <td><%# Eval("TSC_UNIT") %></td>
-                    <td><%# Eval("TSD_RESULTDATE", "{0:dd/MM/yyyy hh:mm tt}") %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("PT_NO")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("PTC_PTNAME")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("BM_NO")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("BMD_DATE", "{0:dd/MM/yyyy}")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("PDC_DESC")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("TSC_RESULT")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("TSC_UNIT")) %></td>
+                    <td><%# HttpUtility.HtmlEncode(Eval("TSD_RESULTDATE", "{0:dd/MM/yyyy hh:mm tt}")) %></td>
                 </tr>
             </ItemTemplate>
         </asp:Repeater>

@@ -124,9 +124,9 @@
                                 <td><%# Eval("PT_NO") %>
                                     <input type="hidden" id="hidPtno" runat="server" value='<%# Eval("PT_NO") %>' />
                                     <input type="hidden" id="hidBmno" runat="server" value='<%# Eval("BM_NO") %>' /></td>
-                                <td><%# Eval("PTC_NAME") %></td>
-                                <td><%# Eval("CUC_NAME") %></td>
-                                <td><%# Eval("DOC_NAME") %></td>
+                                <td><%# HttpUtility.HtmlEncode(Eval("PTC_NAME")) %></td>
+                                <td><%# HttpUtility.HtmlEncode(Eval("CUC_NAME")) %></td>
+                                <td><%# HttpUtility.HtmlEncode(Eval("DOC_NAME")) %></td>
                             </tr>
                         </ItemTemplate>
                     </asp:Repeater>
@@ -152,7 +152,7 @@
                                     <input type="hidden" id="hidReporttype" runat="server" value='<%# Eval("TSC_REPTYPE") %>' />
                                     <input type="hidden" id="hidProGroup" runat="server" value='<%# Eval("PG_CODE") %>' />
                                     <input type="hidden" id="hidSmcSlno" runat="server" value='<%# Eval("SMC_SLNO") %>' /></td>
-                                <td><%# Eval("PDC_DESC") %></td>
+                                <td><%# HttpUtility.HtmlEncode(Eval("PDC_DESC")) %></td>
                                 <td><%# Eval("SMC_SLNO") %></td>
                                 <td><%# NullCheckDate(Eval("TSD_SAMPLEDATE")) %></td>
                                 <td><%# NullCheckDate(Eval("TSD_RESULTDATE")) %></td>

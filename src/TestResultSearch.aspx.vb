@@ -91,6 +91,8 @@ Partial Class LabResult_TestResultSearch
         sbResult.Append("")
 
         Try
+            Dim jsArg As Func(Of Object, String) = Function(value) HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value.ToString()))
+            Dim markFilter As Func(Of Object, String) = Function(value) String.Join("<span style='color:red'>" + HttpUtility.HtmlEncode(paramData("sFilter")) + "</span>", Regex.Split(value.ToString(), Regex.Escape(paramData("sFilter")), RegexOptions.IgnoreCase).Select(Function(part) HttpUtility.HtmlEncode(part)))
             Dim [cType] As String = paramData("Type")
             If ([cType] = "Company") Then
                 tblDesc = _roomBLL.GetCompanyName(paramData("sFilter"))
@@ -99,7 +101,7 @@ Partial Class LabResult_TestResultSearch
                 End If
 
                 For Each row As DataRow In tblDesc.Rows
-                    sbResult.AppendLine("<li><a href=""javascript:InsertCompany('" & row("CUC_NAME").ToString() & "','" & row("CU_CODE") & "');"">" & Regex.Replace(row("CUC_NAME").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbResult.AppendLine("<li><a href=""javascript:InsertCompany('" & jsArg(row("CUC_NAME")) & "','" & jsArg(row("CU_CODE")) & "');"">" & markFilter(row("CUC_NAME")) & "</a></li>")
                 Next
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("</Ul>")
@@ -111,7 +113,7 @@ Partial Class LabResult_TestResultSearch
                     sbResult.AppendLine("<Ul>")
                 End If
                 For Each row As DataRow In tblDesc.Rows
-                    sbResult.AppendLine("<li><a href=""javascript:InsertInsurance('" & row("InsuranceName").ToString() & "','" & row("InsuranceCode") & "');"">" & Regex.Replace(row("InsuranceName").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbResult.AppendLine("<li><a href=""javascript:InsertInsurance('" & jsArg(row("InsuranceName")) & "','" & jsArg(row("InsuranceCode")) & "');"">" & markFilter(row("InsuranceName")) & "</a></li>")
 
                 Next
                 If (tblDesc.Rows.Count > 0) Then
@@ -126,7 +128,7 @@ Partial Class LabResult_TestResultSearch
                     sbResult.AppendLine("<Ul>")
                 End If
                 For Each row As DataRow In tblDesc.Rows
-                    sbResult.AppendLine("<li><a href=""javascript:InsertDoctor('" & row("DocName").ToString() & "','" & row("DoCode") & "');"">" & Regex.Replace(row("DocName").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbResult.AppendLine("<li><a href=""javascript:InsertDoctor('" & jsArg(row("DocName")) & "','" & jsArg(row("DoCode")) & "');"">" & markFilter(row("DocName")) & "</a></li>")
 
                 Next
                 If (tblDesc.Rows.Count > 0) Then
@@ -141,7 +143,7 @@ Partial Class LabResult_TestResultSearch
                 End If
 
                 For Each row As DataRow In tblDesc.Rows
-                    sbResult.AppendLine("<li><a href=""javascript:InsertTestName('" & row("PDC_DESC").ToString() & "','" & row("pd_code") & "');"">" & Regex.Replace(row("PDC_DESC").ToString, paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbResult.AppendLine("<li><a href=""javascript:InsertTestName('" & jsArg(row("PDC_DESC")) & "','" & jsArg(row("pd_code")) & "');"">" & markFilter(row("PDC_DESC")) & "</a></li>")
                 Next
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("</Ul>")
@@ -196,6 +198,7 @@ Partial Class LabResult_TestResultSearch
                 Else
                     _genFn.RunScript(Me, "ShowError('Warning','Please enter from date ');", True)
                     txtFromDate.Focus()
+                    Exit Sub
                 End If
 
                 If (txtToDate.Value.Trim.Length > 0) Then
@@ -205,6 +208,7 @@ Partial Class LabResult_TestResultSearch
                 Else
                     _genFn.RunScript(Me, "ShowError('Warning','Please enter to date ');", True)
                     txtToDate.Focus()
+                    Exit Sub
                 End If
 
                 Select Case cmbSearch.Value.Trim
@@ -232,7 +236,7 @@ Partial Class LabResult_TestResultSearch
 
                         If (txtPtName.Value.Trim.Length > 0) Then
                             SqlQuery = SqlQuery & _
-                               "     AND upper(PTC_NAME) LIKE '%" & txtPtName.Value.Trim.ToUpper.Replace("'", "") & "%' "
+                               "     AND upper(PTC_NAME) LIKE '%" & txtPtName.Value.Trim.ToUpper.Replace("'", "''") & "%' "
 
                         End If
 
@@ -298,7 +302,7 @@ Partial Class LabResult_TestResultSearch
 
                         If (txtPtName.Value.Trim.Length > 0) Then
                             SqlQuery = SqlQuery & _
-                               "     AND upper(PTC_NAME) LIKE '%" & txtPtName.Value.Trim.ToUpper.Replace("'", "") & "' "
+                               "     AND upper(PTC_NAME) LIKE '%" & txtPtName.Value.Trim.ToUpper.Replace("'", "''") & "' "
 
                         End If
 
@@ -364,7 +368,7 @@ Partial Class LabResult_TestResultSearch
 
                         If (txtPtName.Value.Trim.Length > 0) Then
                             SqlQuery = SqlQuery & _
-                               "     AND upper(PTC_NAME) = '" & txtPtName.Value.Trim.ToUpper.Replace("'", "") & "' "
+                               "     AND upper(PTC_NAME) = '" & txtPtName.Value.Trim.ToUpper.Replace("'", "''") & "' "
 
                         End If
 
@@ -430,7 +434,7 @@ Partial Class LabResult_TestResultSearch
 
                         If (txtPtName.Value.Trim.Length > 0) Then
                             SqlQuery = SqlQuery & _
-                               "     AND upper(PTC_NAME) LIKE '" & txtPtName.Value.Trim.ToUpper.Replace("'", "") & "%' "
+                               "     AND upper(PTC_NAME) LIKE '" & txtPtName.Value.Trim.ToUpper.Replace("'", "''") & "%' "
 
                         End If
 
@@ -571,7 +575,7 @@ Partial Class LabResult_TestResultSearch
                 If (pt_no.Trim.Length > 0) Then
                     Dim tblPatient As New DataTable
                     tblPatient = patienyBL.GetPatientById(pt_no, "", "", "", "")
-                    If IsDBNull(tblPatient.Rows(0)("PTC_EMAIL")) Then
+                    If tblPatient.Rows.Count = 0 OrElse IsDBNull(tblPatient.Rows(0)("PTC_EMAIL")) Then
                         _genFn.RunScript(Me, "$('#DivMailBtn').hide();", True)
                     Else
                         _genFn.RunScript(Me, "$('#DivMailBtn').show();", True)
@@ -735,20 +739,20 @@ Partial Class LabResult_TestResultSearch
                     sb.Append("<table cellspace='0' cellpading='0' style='width: 100%;margin-top: 33px;min-height: 214px;'>")
                     sb.Append("<tr>")
                     sb.Append("<td style='width:20%' ><b>Patient Name:</b></td>")
-                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & tblPatient.Rows(0)("PTC_PTNAME") & "</b></td>")
+                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & HttpUtility.HtmlEncode(tblPatient.Rows(0)("PTC_PTNAME")) & "</b></td>")
                     sb.Append("<td rowspan='3'><img src='img/email.png' style='  position: fixed;  margin-top: -44px;  margin-left: -52px;  border-radius: 72px;  border: 1px solid white;  box-shadow: -5px 5px 7px gray;'/></td>")
                     sb.Append("</tr>")
                     sb.Append("<tr>")
                     sb.Append("<td style='width:20%'><b>Patient#:</b></td>")
-                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & tblPatient.Rows(0)("PT_NO") & "</b></td>")
+                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & HttpUtility.HtmlEncode(tblPatient.Rows(0)("PT_NO")) & "</b></td>")
                     sb.Append("</tr>")
                     sb.Append("<tr>")
                     sb.Append("<td style='width:20%'><b>Email:</b></td>")
-                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & tblPatient.Rows(0)("PTC_EMAIL") & "</b></td>")
+                    sb.Append("<td style='width:70%'><b style='color: rgba(0, 54, 194, 0.89);'>" & HttpUtility.HtmlEncode(tblPatient.Rows(0)("PTC_EMAIL")) & "</b></td>")
                     sb.Append("</tr>")
                     sb.Append("<tr>")
                     sb.Append("<td style='width:20%'><b>Bill#:</b></td>")
-                    sb.Append("<td><b style='color: rgba(0, 54, 194, 0.89);'>" & hidBmNo.Value.Trim() & "</b></td>")
+                    sb.Append("<td><b style='color: rgba(0, 54, 194, 0.89);'>" & HttpUtility.HtmlEncode(hidBmNo.Value.Trim()) & "</b></td>")
                     sb.Append("</tr>")
                     sb.Append("</table>")
                     sb.Append("<div style='width:100%; background-color: rgb(0, 114, 198);'>")

@@ -28,7 +28,7 @@ Public Class ResultViewAndMailTests
         site.PostBack(RowField(site, 0, "hidBmcCnt").Replace("hidBmcCnt", "lnkView"))
         Assert.Contains("PrintPreview('ResultPrintPreview.aspx?Page=ResultPrint');", site.Html)
         Dim preview As String = site.Fetch("ResultPrintPreview.aspx?Page=ResultPrint")
-        Assert.Matches("MARY JONES[\s\S]*LB0001[\s\S]*CHOLESTEROL</td>\s*<td>180</td>", preview)
+        Assert.Matches("MARY O&#39;NEIL[\s\S]*LB0001[\s\S]*CHOLESTEROL</td>\s*<td>180</td>", preview)
         Assert.DoesNotContain("TRIGLYCERIDES", preview)
 
         site.PostBack(RowField(site, 1, "hidBmcCnt").Replace("hidBmcCnt", "lnkView"))
@@ -53,7 +53,7 @@ Public Class ResultViewAndMailTests
         site.Fields(RowField(site, 1, "chkMail")) = "on"
         site.PostBack("btnMailSend")
         Assert.Contains("OpenMailDialog();", site.Html)
-        Assert.Matches("MARY JONES[\s\S]*00000123[\s\S]*mary@example.com[\s\S]*LB0001[\s\S]*id='btnSend'", site.Html)
+        Assert.Matches("MARY O&#39;NEIL[\s\S]*00000123[\s\S]*mary@example.com[\s\S]*LB0001[\s\S]*id='btnSend'", site.Html)
 
         Dim before As String() = Directory.GetFiles(MailDir)
         Assert.Equal("Sent", site.Fetch("ResultPrintPreview.aspx?Page=ResultMail", True))

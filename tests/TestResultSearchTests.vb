@@ -41,7 +41,7 @@ Public Class TestResultSearchTests
     <Theory>
     <InlineData("Company", "acm", "InsertCompany('ACME TRADING','C001');""><span style='color:red'>acm</span>E TRADING")>
     <InlineData("Insurence", "care", "InsertInsurance('GULF CARE','I01');"">GULF <span style='color:red'>care</span>")>
-    <InlineData("Doctor", "smi", "InsertDoctor('JOHN SMITH','D01');"">JOHN <span style='color:red'>smi</span>TH")>
+    <InlineData("Doctor", "souz", "InsertDoctor('JOHN D\u0027SOUZA','D01');"">JOHN D&#39;<span style='color:red'>souz</span>A")>
     <InlineData("TestName", "chol", "InsertTestName('CHOLESTEROL','T101');""><span style='color:red'>chol</span>ESTEROL")>
     <InlineData("TestName", "zzz", "No Data Found")>
     Public Sub LooksUpByPartOfName(ByVal type As String, ByVal filter As String, ByVal expected As String)
@@ -52,7 +52,9 @@ Public Class TestResultSearchTests
 
     <Fact>
     Public Sub SearchesBillsInDateRange()
-        Assert.Equal("LB0001,LB0002", Bills(Search(SiteClient.SignedIn(), "AW")))
+        Dim site As SiteClient = Search(SiteClient.SignedIn(), "AW")
+        Assert.Equal("LB0001,LB0002", Bills(site))
+        Assert.Contains("<td>MARY O&#39;NEIL</td>", site.Html)
     End Sub
 
     <Theory>
@@ -62,6 +64,7 @@ Public Class TestResultSearchTests
     <InlineData("EX", "txtBillNo", "LB0002", "LB0002")>
     <InlineData("EX", "txtPtNo", "456", "LB0002")>
     <InlineData("AW", "txtPtName", "brown", "LB0002")>
+    <InlineData("AW", "txtPtName", "o'neil", "LB0001")>
     <InlineData("ST", "txtpolicyNo", "POL55", "LB0001")>
     <InlineData("ED", "txtSampleNo", "100", "LB0002")>
     <InlineData("AW", "HidCustCode", "C002", "LB0002")>
