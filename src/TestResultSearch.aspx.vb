@@ -52,9 +52,6 @@ Partial Class LabResult_TestResultSearch
         Dim _menubll As New MenuBLL
         Dim tblMenu As New DataTable
 
-        Dim TvMenu As New StringBuilder
-        Dim RootPath As String = ""
-
         tblMenu = _menubll.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "LR", "S", "")
 
         ViewState("Rights") = tblMenu
@@ -83,8 +80,6 @@ Partial Class LabResult_TestResultSearch
     Public Shared Function LoadAjax(paramData As Dictionary(Of String, String)) As String
 
         Dim _roomBLL As New PAssessmentBLL()
-        Dim invBll As New InvestigationBLL
-        Dim insBll As New InsuranceBLL
         Dim tblDesc As New DataTable
         Dim sbResult As New StringBuilder
         Dim resultString As String
@@ -177,7 +172,6 @@ Partial Class LabResult_TestResultSearch
     ''' <remarks></remarks>
     Private Sub FillMainRepeater(Optional ByVal bmcSlno As String = "")
         Try
-            Dim patientBll As New PatientBLL
             Dim dt As DateTime
             Dim dtTo As DateTime
             Dim SqlQuery As String
