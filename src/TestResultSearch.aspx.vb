@@ -36,7 +36,6 @@ Partial Class LabResult_TestResultSearch
                 End If
 
             Catch ex As Exception
-                Dim _genFn As New GenFunction
                 _genFn.RunScript(Me, "ShowError('Error','Something wrong happened ');", True)
             End Try
 
@@ -67,7 +66,6 @@ Partial Class LabResult_TestResultSearch
             Dim bLL As New PatientBLL
             txtPtNo.Value = bLL.PatientNumberConvert(txtPtNo.Value)
             hdnptno.Value = txtPtNo.Value
-            txtPtNo.Value = hdnptno.Value
 
         End If
         FillMainRepeater()
@@ -493,7 +491,6 @@ Partial Class LabResult_TestResultSearch
             End If
 
         Catch ex As Exception
-            Dim _genFn As New GenFunction
             _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             _genFn.RunScript(Me, "ShowError('Error','Error on load repeater');", True)
         End Try
@@ -511,7 +508,6 @@ Partial Class LabResult_TestResultSearch
             Dim bLL As New PatientBLL
             txtPtNo.Value = bLL.PatientNumberConvert(txtPtNo.Value)
             hdnptno.Value = txtPtNo.Value
-            txtPtNo.Value = hdnptno.Value
 
         End If
         FillMainRepeater()
@@ -525,10 +521,7 @@ Partial Class LabResult_TestResultSearch
             Return ""
         End If
 
-        Dim rtrn As String = CType(myValue, DateTime).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
-
-
-        Return rtrn
+        Return CType(myValue, DateTime).ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
     End Function
 #Region "Bind Detailed Bill Repeaters "
 
@@ -650,11 +643,9 @@ Partial Class LabResult_TestResultSearch
                 drow("SMC_SLNO") = CType(e.Item.FindControl("hidSmcSlno"), HtmlControls.HtmlInputHidden).Value.Trim()
                 dt.Rows.Add(drow)
 
-                Dim RS As String
-                RS = "ResultPrintPreview.aspx?Page=ResultPrint"
                 Session("PrintData") = dt
                 If dt.Rows.Count > 0 Then
-                    _genFn.RunScript(Me, "PrintPreview('" & RS & "');", True)
+                    _genFn.RunScript(Me, "PrintPreview('ResultPrintPreview.aspx?Page=ResultPrint');", True)
                 End If
 
                 Dim lblHosp As Web.UI.WebControls.Label = CType(RptTestStatusMainList.Items(Val(hidRowNUm.Value.Trim)).FindControl("txtHosp"), Web.UI.WebControls.Label)
@@ -675,7 +666,7 @@ Partial Class LabResult_TestResultSearch
     Protected Sub btnMailSend_ServerClick(sender As Object, e As EventArgs) Handles btnMailSend.ServerClick
         Try
             Dim pt_no As String = hidPtNo.Value.Trim
-            If (pt_no.ToString.Trim.Length > 0) Then
+            If (pt_no.Trim.Length > 0) Then
                 Dim sb As New StringBuilder
                 Dim patienyBL As New PatientBLL
                 Dim tblPatient As New DataTable
