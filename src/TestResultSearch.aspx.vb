@@ -86,8 +86,8 @@ Partial Class LabResult_TestResultSearch
         Try
             Dim jsArg As Func(Of Object, String) = Function(value) HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value.ToString()))
             Dim markFilter As Func(Of Object, String) = Function(value) String.Join("<span style='color:red'>" + HttpUtility.HtmlEncode(paramData("sFilter")) + "</span>", Regex.Split(value.ToString(), Regex.Escape(paramData("sFilter")), RegexOptions.IgnoreCase).Select(Function(part) HttpUtility.HtmlEncode(part)))
-            Dim [cType] As String = paramData("Type")
-            If ([cType] = "Company") Then
+            Dim lookupType As String = paramData("Type")
+            If (lookupType = "Company") Then
                 tblDesc = _roomBLL.GetCompanyName(paramData("sFilter"))
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("<Ul>")
@@ -100,7 +100,7 @@ Partial Class LabResult_TestResultSearch
                     sbResult.AppendLine("</Ul>")
                 End If
 
-            ElseIf ([cType] = "Insurence") Then
+            ElseIf (lookupType = "Insurence") Then
                 tblDesc = _roomBLL.GetInsurence(paramData("sFilter"))
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("<Ul>")
@@ -112,7 +112,7 @@ Partial Class LabResult_TestResultSearch
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("</Ul>")
                 End If
-            ElseIf ([cType] = "Doctor") Then
+            ElseIf (lookupType = "Doctor") Then
                 Dim DoctorBll As New DoctorBLL
                 Dim DoctorFilter As String = ""
                 DoctorFilter = " DOC_NAME like '%" & paramData("sFilter").ToUpper().Replace("'", "''") & "%' "
@@ -127,7 +127,7 @@ Partial Class LabResult_TestResultSearch
                 If (tblDesc.Rows.Count > 0) Then
                     sbResult.AppendLine("</Ul>")
                 End If
-            ElseIf ([cType] = "TestName") Then
+            ElseIf (lookupType = "TestName") Then
                 Dim _labResulltBll As New LabResultBLL
                 tblDesc = _labResulltBll.GetTestNamesInLabResult(HttpContext.Current.Session("HoCode"), paramData("sFilter"))
 
